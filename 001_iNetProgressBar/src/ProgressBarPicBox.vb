@@ -373,12 +373,12 @@ Public Class ProgressBarPicBox
             Dim r As New Rectangle(0, 0, CInt(Me.ClientRectangle.Width * Percentage), Me.ClientRectangle.Height)
             ' The gradient spans the whole client rectangle, not just the filled part, so the
             ' colours stay fixed to the control as the bar grows.
-            Using LinearGradientBrush As New Drawing2D.LinearGradientBrush(Me.ClientRectangle, BlendColor1, BlendColor2, Drawing2D.LinearGradientMode.Vertical)
+            Using LinearGradientBrush As New Drawing2D.LinearGradientBrush(Me.ClientRectangle, BlendColor1, BlendColor2, If(ColorType = ProgressBarPicBox.BarColorTypeEnum.HorizontalBlend, Drawing2D.LinearGradientMode.Horizontal, Drawing2D.LinearGradientMode.Vertical))
                 Select Case ColorType
-                    Case ProgressBarPicBox.BarColorTypeEnum.VerticalBlend
-                        ' There are three stops from top to bottom: BlendColor1, BlendColor2 and
-                        ' BarColor. With the defaults the bar fades from transparent at the top to
-                        ' green by the middle.
+                    Case ProgressBarPicBox.BarColorTypeEnum.VerticalBlend, ProgressBarPicBox.BarColorTypeEnum.HorizontalBlend
+                        ' There are three stops from top to bottom, or left to right for
+                        ' HorizontalBlend: BlendColor1, BlendColor2 and BarColor. With the defaults
+                        ' the bar fades from transparent at the top (left) to green by the middle.
                         ColorBlend.Colors = New Color() {BlendColor1, BlendColor2, Color}
                         ColorBlend.Positions = New Single() {0.0F, 0.5F, 1.0F}
                         LinearGradientBrush.InterpolationColors = ColorBlend
