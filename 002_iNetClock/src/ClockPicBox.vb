@@ -687,7 +687,7 @@ Return1:
     Private Sub DrawClockHands(ByRef g As Graphics, Radius As Integer, Type As ClockTypeStruct, Time As DateTime, SecondHandsEnable As Boolean, HandCoverEnable As Boolean, HourExact As Boolean, MinutesExact As Boolean)
         Dim Position As Single = 0
 
-        HourHandBrush = New SolidBrush(_HourHandBackColor)
+        MinuteHandBrush = New SolidBrush(_MinuteHandBackColor)
         Position = GetMinuteRotation(Time, MinutesExact)                                    ' Draw Minute Hand
         _ClockDrwState = g.Save
         ' RotateTransform turns clockwise on screen and the hand rectangles point to negative Y,
@@ -698,7 +698,7 @@ Return1:
         g.DrawRectangle(MinuteHandPen, MinuteHandRectangle)
         g.Restore(_ClockDrwState)
 
-        MinuteHandBrush = New SolidBrush(_MinuteHandBackColor)
+        HourHandBrush = New SolidBrush(_HourHandBackColor)
         Position = GetHourRotation(Time, Type, HourExact)                                   ' Draw Hour Hand'
         _ClockDrwState = g.Save
         g.RotateTransform(Position)
