@@ -743,7 +743,7 @@ Return1:
         If Enable Then
             Dim StrOut As String = Time.ToLocalTime.ToString("ddd")
             If Type = True Then
-                StrOut = Time.ToLocalTime.ToString("dddd").Substring(0, 3)
+                StrOut = Time.ToLocalTime.ToString("dddd")
             End If
             g.DrawString(StrOut, WeekDayFont, WeekDayBrush, WeekDayPosition, WeekDayFormat)
         End If
