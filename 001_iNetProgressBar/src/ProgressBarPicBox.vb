@@ -201,6 +201,7 @@ Public Class ProgressBarPicBox
 
 
     Public Sub New()
+        InitializeComponent()
         Percentage = 0
         ' ResizeRedraw repaints the whole control on every size change, and double buffering keeps
         ' the repeated invalidation from flickering.

@@ -214,6 +214,7 @@ Public Class ClockPicBox
     Public Sub New()
 
         MyBase.New()
+        InitializeComponent()
         ' Repaints the whole control on resize so the dial rescales to the new client size.
         Me.ResizeRedraw = True
 
