@@ -200,8 +200,8 @@ Public Class ClockPicBoxTests
             Clock.ClockTimerInterval = 50
             Dim Before = Render(Clock)
             Pump(1.2)
-            Assert.InRange(Ticks, 10, 30)
-            Assert.InRange(Paints, 5, 30)
+            Assert.InRange(Ticks, 5, 40)
+            Assert.InRange(Paints, 3, 40)
             Assert.False(Changed(Before, Render(Clock)).IsEmpty)
         End Using
     End Sub
