@@ -245,6 +245,7 @@ Public Class ProgressBarPicBox
             ' A maximum not above Minimum is replaced by Minimum + 100. For example, Minimum 10
             ' with Maximum set to 5 gives 110.
             _Maximum = If(_Maximum <= _Minimum, _Minimum + 100, _Maximum)
+            _Value = If(_Value > _Maximum, _Maximum, _Value)
             _Percentage = GetPercentage(_Value, _Maximum, _Minimum)
             Me.Invalidate()
         End Set
@@ -259,6 +260,7 @@ Public Class ProgressBarPicBox
             ' A minimum not below Maximum falls back to 0. For example, Maximum 100 with Minimum
             ' set to 150 gives 0.
             _Minimum = If(_Minimum >= _Maximum, 0, _Minimum)
+            _Value = If(_Value < _Minimum, _Minimum, _Value)
             _Percentage = GetPercentage(_Value, _Maximum, _Minimum)
             Me.Invalidate()
         End Set

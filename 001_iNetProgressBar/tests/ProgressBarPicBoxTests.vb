@@ -66,6 +66,13 @@ Public Class ProgressBarPicBoxTests
         Assert.Equal(120, Bar.Maximum)
         Bar.Minimum = 500
         Assert.Equal(0, Bar.Minimum)
+        Bar.Maximum = 50
+        Assert.Equal(50, Bar.Value)
+        Assert.Equal(1.0F, Bar.Percentage)
+        Bar.Value = 10
+        Bar.Minimum = 40
+        Assert.Equal(40, Bar.Value)
+        Assert.Equal(0.0F, Bar.Percentage)
     End Sub
 
     <Fact>
