@@ -390,6 +390,7 @@ Public Class ProgressBarPicBox
                         .FillRectangle(SolidBrush, r)
                 End Select
             End Using
+            SolidBrush.Dispose()
         End With
     End Sub
 
@@ -403,20 +404,23 @@ Public Class ProgressBarPicBox
         With Text
             If .Enable Then
                 Dim r As New RectangleF, rTop As Region = Nothing, rBottom As Region = Nothing
+                Dim OverlayBrush As New SolidBrush(.ColorOverlay), TextBrush As New SolidBrush(.Color)
                 r = Me.ClientRectangle
                 r.Width *= Percentage
                 rTop = New Region(r)
                 rBottom = New Region(.DrawingRectangleF)
                 rBottom.Exclude(rTop)
                 Graphic.Clip = rTop
-                Graphic.DrawString(.Text, .Font, New SolidBrush(.ColorOverlay), .DrawingRectangleF, .TextAlign)
+                Graphic.DrawString(.Text, .Font, OverlayBrush, .DrawingRectangleF, .TextAlign)
                 Graphic.Clip = rBottom
-                Graphic.DrawString(.Text, .Font, New SolidBrush(.Color), .DrawingRectangleF, .TextAlign)
+                Graphic.DrawString(.Text, .Font, TextBrush, .DrawingRectangleF, .TextAlign)
                 rTop.Dispose()
                 rBottom.Dispose()
+                OverlayBrush.Dispose()
+                TextBrush.Dispose()
                 ' The clip is reset to the whole client area so that later labels and the border
                 ' are not limited to this label's last region.
-                Graphic.Clip = New Region(Me.ClientRectangle)
+                Graphic.SetClip(Me.ClientRectangle)
             End If
         End With
     End Sub
@@ -432,6 +436,7 @@ Public Class ProgressBarPicBox
     Private Sub DrawBorder(ByVal g As System.Drawing.Graphics, ByVal Width As Integer)
         Dim P As New Pen(Color.DarkGray, Width)
         g.DrawRectangle(P, Me.ClientRectangle)
+        P.Dispose()
     End Sub
     ''' <summary>
     ''' The width is split into thirds and padding is applied inside each third. For example, Width
