@@ -688,6 +688,7 @@ Return1:
     Private Sub DrawClockHands(ByRef g As Graphics, Radius As Integer, Type As ClockTypeStruct, Time As DateTime, SecondHandsEnable As Boolean, HandCoverEnable As Boolean, HourExact As Boolean, MinutesExact As Boolean)
         Dim Position As Single = 0
 
+        MinuteHandBrush.Dispose()
         MinuteHandBrush = New SolidBrush(_MinuteHandBackColor)
         Position = GetMinuteRotation(Time, MinutesExact)                                    ' Draw Minute Hand
         _ClockDrwState = g.Save
@@ -699,6 +700,7 @@ Return1:
         g.DrawRectangle(MinuteHandPen, MinuteHandRectangle)
         g.Restore(_ClockDrwState)
 
+        HourHandBrush.Dispose()
         HourHandBrush = New SolidBrush(_HourHandBackColor)
         Position = GetHourRotation(Time, Type, HourExact)                                   ' Draw Hour Hand'
         _ClockDrwState = g.Save
@@ -709,6 +711,7 @@ Return1:
 
         If SecondHandsEnable Then                                                           ' Draw Second Hand'
             ' Rebuilt on every paint so SecondHandBackColor shows on the next repaint.
+            SecondHandBrush.Dispose()
             SecondHandBrush = New SolidBrush(_SecondHandBackColor)
             Position = GetSecondRotation(Time)
             _ClockDrwState = g.Save
@@ -806,6 +809,7 @@ Return1:
             ' With the default radius this is a square from -880 of side 1760 around the centre.
             Dim SnoozeRadius As Integer = -Radius
             Dim SnoozeSize As Integer = 2 * Radius
+            SnoozeBrush.Dispose()
             SnoozeBrush = New SolidBrush(BackColor)
             Dim rec As New Rectangle(SnoozeRadius, SnoozeRadius, SnoozeSize, SnoozeSize)
             StartAngle = GetHourRotation(SnoozeStart, Type, True)
