@@ -2,7 +2,7 @@ Imports System
 Imports System.ComponentModel
 Imports System.ComponentModel.Design
 
-<System.ComponentModel.Description("iNetProgressBar DortaTec" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Progressbar based on a PictureBox with additional information inside"), DesignTimeVisible(True), _
+<System.ComponentModel.Description("iNetProgressBar DortaTec" & vbCrLf & "Progressbar based on a PictureBox with additional information inside"), DesignTimeVisible(True), _
 DefaultProperty("Value")> _
 Public Class ProgressBarPicBox
 
@@ -351,7 +351,7 @@ Public Class ProgressBarPicBox
         With e.Graphics
             ' TextContrast accepts 0 to 12 and affects the ClearType rendering set on the next
             ' line.
-            e.Graphics.TextContrast = 4
+            .TextContrast = 4
             .TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
             DrawProgressBar(e.Graphics, _BarColorType, _BarColor, _BarBlendColor1, _BarBlendColor2, _Percentage)
             DrawText(e.Graphics, _Text1, _Percentage)
