@@ -19,7 +19,7 @@ Public Class ClockPicBox
     '        Get/Set(NumCnt As Integer)                                'Get Or Set r FaceNumbers Count
     '        Get/Set(SecondHandShow As Boolean)                        'Get Or Set r Second Hand Show/No Show
 
-    Dim WithEvents _GeneralTimer As Timer
+    Dim WithEvents _ClockTimer As Timer
     '-------------------------------------------------------------------------------------------------------------------
     ' Variables And Constants
     '           Protected :  Private
@@ -221,8 +221,8 @@ Public Class ClockPicBox
         ClockInit()
 
         ' Initialise timer
-        _GeneralTimer = New Timer
-        With _GeneralTimer
+        _ClockTimer = New Timer
+        With _ClockTimer
             .Interval = 100
             .Enabled = True
         End With
@@ -232,7 +232,7 @@ Public Class ClockPicBox
     ' ==> Properties
     Public Property ClockTimerInterval As Integer
         Get
-            ClockTimerInterval = _GeneralTimer.Interval
+            ClockTimerInterval = _ClockTimer.Interval
         End Get
         Set(value As Integer)
             ' Clamped to 20..500 milliseconds.
@@ -242,7 +242,7 @@ Public Class ClockPicBox
             If value < 20 Then
                 value = 20
             End If
-            _GeneralTimer.Interval = value
+            _ClockTimer.Interval = value
         End Set
     End Property
 
@@ -873,7 +873,7 @@ Return1:
         End If
     End Sub
 
-    Private Sub _ClockTimer_Tick(sender As Object, e As EventArgs) Handles _GeneralTimer.Tick
+    Private Sub _ClockTimer_Tick(sender As Object, e As EventArgs) Handles _ClockTimer.Tick
         ' Invalidate only queues a paint, which runs after this handler returns, so the snooze
         ' state set below is already current when painting.
         _ClockTime = Now()
