@@ -11,12 +11,12 @@ Public Class ClockPicBox
     ' User Interface
     ' --------------
     ' >> Properties
-    '        Get/Set(Type As ClockTypeStruct)                          'Get Or Set ClockType (12-Hours/24-Hours)
+    '        Get/Set(ClockType As ClockTypeStruct)                     'Get Or Set ClockType (12-Hours/24-Hours)
     '        Get/Set(ClockTimerInterval As Integer)                    'Get Or Set TimerInterval
     '        Get/Set(ClockMinExact As Boolean)                         'Get Or Set Minute exact mode
     '        Get/Set(ClockHourExact As Boolean)                        'Get Or Set r Hour exact mode
-    '        Get/Set(NumShow As Boolean)                               'Get Or Set r FaceNumbers Show/Not Show
-    '        Get/Set(NumCnt As Integer)                                'Get Or Set r FaceNumbers Count
+    '        Get/Set(FaceNumShow As Boolean)                           'Get Or Set r FaceNumbers Show/Not Show
+    '        Get/Set(FaceNumCnt As Integer)                            'Get Or Set r FaceNumbers Count
     '        Get/Set(SecondHandShow As Boolean)                        'Get Or Set r Second Hand Show/No Show
 
     Dim WithEvents _ClockTimer As Timer
