@@ -528,21 +528,20 @@ Public Class ClockPicBox
             ' Clamped to 1 up to the hour count of ClockType as it stands at assignment. A later
             ' ClockType change does not re-clamp. No repaint is requested, so the change shows on
             ' the next tick.
-            Dim temp As Integer = value
-            If temp < 1 Then
-                temp = 1
+            If value < 1 Then
+                value = 1
             End If
             If _ClockType = ClockTypeStruct.Hour24 Then
-                If temp > 24 Then
-                    temp = 24
+                If value > ClockTypeStruct.Hour24 Then
+                    value = ClockTypeStruct.Hour24
                 End If
             End If
             If _ClockType = ClockTypeStruct.Hour12 Then
-                If temp > 12 Then
-                    temp = 12
+                If value > ClockTypeStruct.Hour12 Then
+                    value = ClockTypeStruct.Hour12
                 End If
             End If
-            _FaceNumCnt = temp
+            _FaceNumCnt = value
         End Set
     End Property
 
@@ -585,18 +584,17 @@ Public Class ClockPicBox
     Private Sub SetScale(ByRef ClockGraphic As Graphics)
         Dim sizeX As Single = Me.ClientSize.Width
         Dim sizeY As Single = Me.ClientSize.Height
-        Dim clockSize As Size = Me.Size
         'Beschermen van de Graphics in geval sizeX of sizeY nul zijn
         '-------------------------------------------------------------
         If sizeX <> 0 And sizeY <> 0 Then
             ' The origin moves to the client centre. Every drawing position below is relative to
             ' the dial centre, with negative Y pointing up.
-            ClockGraphic.TranslateTransform(CSng(sizeX / 2), CSng(sizeY / 2))
-            Dim scale As Single = Math.Min(CSng((sizeX / ClockGraphic.DpiX)), CSng((sizeY / ClockGraphic.DpiX)))
+            ClockGraphic.TranslateTransform(sizeX / 2, sizeY / 2)
+            Dim scale As Single = Math.Min(sizeX / ClockGraphic.DpiX, sizeY / ClockGraphic.DpiX)
             ' Both factors equal the smaller client side in pixels divided by 2000, so the
             ' 2000-unit dial (radius 1000) fits that side. A 400 x 300 client gives 0.15 pixels
             ' per unit and a 150-pixel radius.
-            ClockGraphic.ScaleTransform(CSng((scale * ClockGraphic.DpiX) / 2000), CSng((scale * ClockGraphic.DpiY) / 2000))
+            ClockGraphic.ScaleTransform(scale * ClockGraphic.DpiX / 2000, scale * ClockGraphic.DpiY / 2000)
         End If
     End Sub
 
@@ -647,10 +645,10 @@ Public Class ClockPicBox
             End If
 
             ' Each tick runs from Radius inward by Difference.
-            StartX = GetCos(CSng(((i) * StdAngle) + 90)) * CSng(Radius)
-            StartY = GetSin(CSng(((i) * StdAngle) + 90)) * CSng(Radius)
-            FinishX = GetCos(CSng(((i) * StdAngle) + 90)) * CSng(Radius - Difference)
-            FinishY = GetSin(CSng(((i) * StdAngle) + 90)) * CSng(Radius - Difference)
+            StartX = GetCos((i * StdAngle) + 90) * Radius
+            StartY = GetSin((i * StdAngle) + 90) * Radius
+            FinishX = GetCos((i * StdAngle) + 90) * (Radius - Difference)
+            FinishY = GetSin((i * StdAngle) + 90) * (Radius - Difference)
             g.DrawLine(MinutePen, StartX, StartY, FinishX, FinishY)
         Next
     End Sub
@@ -662,23 +660,22 @@ Public Class ClockPicBox
 
         If Enable Then
             ' NumCnt below 1 draws no numbers.
-            If NumCnt < 1 Then GoTo Return1
-            If _FaceNumCnt > 24 Then GoTo Return1
+            If NumCnt < 1 Then Exit Sub
+            If _FaceNumCnt > ClockTypeStruct.Hour24 Then Exit Sub
             For i = 0 To NumCnt Step 1
                 If i <> 0 Then
                     ' Spreads NumCnt labels evenly over the dial. Conversion to Integer rounds, so
                     ' NumCnt 5 on a 12-hour dial labels 2, 5, 7, 10 and 12. i = 0 is skipped, so
                     ' the top label reads 12 or 24 instead of 0.
                     Dim hi As Integer = ((i * Type) / NumCnt)
-                    StartX = GetCos(CSng((CSng(hi) * StdAngle) + 90)) * CSng(Radius - FaceNumRadiusDiff)
-                    StartY = GetSin(CSng((CSng(hi) * StdAngle) + 90)) * CSng(Radius - FaceNumRadiusDiff)
+                    StartX = GetCos((hi * StdAngle) + 90) * (Radius - FaceNumRadiusDiff)
+                    StartY = GetSin((hi * StdAngle) + 90) * (Radius - FaceNumRadiusDiff)
                     ' Coordinates are negated. With the +90 offset this puts hour 0 at the top and
                     ' increases clockwise, matching the hands; hour 3 of 12 lands at the right.
                     g.DrawString(hi.ToString, FaceNumFont, FaceNumBrush, -StartX, -StartY, FaceNumFormat)
                 End If
             Next
         End If
-Return1:
     End Sub
 
     ''' <summary>
@@ -917,9 +914,9 @@ Return1:
         Dim sngPosM As Single = 0
         If MinutesExact Then
             ' Seconds add 0.1 degree each; 10:20:30 gives 120 + 3 = 123 degrees.
-            sngPosM = (stdPos * CType(Time.Minute, Single)) + (CType(Time.Second, Single) * (stdPos / 60))
+            sngPosM = (stdPos * Time.Minute) + (Time.Second * (stdPos / 60))
         Else
-            sngPosM = (stdPos * CType(Time.Minute, Single))
+            sngPosM = (stdPos * Time.Minute)
         End If
         Return sngPosM
     End Function
