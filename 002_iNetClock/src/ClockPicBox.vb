@@ -130,7 +130,7 @@ Public Class ClockPicBox
 
     'Week Day
     '-----------------------------------------------------------------
-    Private _WeekDayShow As Boolean = True
+    Private _WeekDayEnable As Boolean = True
     Dim WeekDayFont As New Font("Bauhaus 93", 150, FontStyle.Regular)
     Private _WeekDayType As Boolean = False 'False= 3 Chars, True= Full Day Name
     Dim WeekDayFormat As New System.Drawing.StringFormat()
@@ -442,10 +442,10 @@ Public Class ClockPicBox
 
     Public Property WeekDayEnable As Boolean
         Get
-            WeekDayEnable = _WeekDayShow
+            WeekDayEnable = _WeekDayEnable
         End Get
         Set(value As Boolean)
-            _WeekDayShow = value
+            _WeekDayEnable = value
             Me.Invalidate()
         End Set
     End Property
@@ -573,7 +573,7 @@ Public Class ClockPicBox
         '-------------------------------------------------------------------------------------------------------------
         DrawAlarmText(g, _AlarmTime, _AlarmEnable, _AlarmTextShow, _AlarmEventShow, _AlarmEventEnable)  'Draw Alarm Text Above/Below Center
         '-------------------------------------------------------------------------------------------------------------
-        DrawWeekDay(g, _ClockTime, _WeekDayShow, _WeekDayType)                   'Draw Weekday
+        DrawWeekDay(g, _ClockTime, _WeekDayEnable, _WeekDayType)                 'Draw Weekday
         DrawDaylightInfo(g, _ClockTime, _DaylightInfoShow)
         '-------------------------------------------------------------------------------------------------------------
         DrawAlarmHand(g, _ClockFaceRadius, _ClockType, _AlarmEnable, _AlarmHandShow, _AlarmTime)  'Draw Alarm Needle
