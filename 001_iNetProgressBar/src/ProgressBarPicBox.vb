@@ -403,7 +403,7 @@ Public Class ProgressBarPicBox
     Public Sub DrawText(ByRef Graphic As System.Drawing.Graphics, ByRef Text As ProgressbarTextDefinition, ByVal Percentage As Single)
         With Text
             If .Enable Then
-                Dim r As New RectangleF, rTop As Region = Nothing, rBottom As Region = Nothing
+                Dim r As RectangleF, rTop As Region, rBottom As Region
                 Dim OverlayBrush As New SolidBrush(.ColorOverlay), TextBrush As New SolidBrush(.Color)
                 r = Me.ClientRectangle
                 r.Width *= Percentage
